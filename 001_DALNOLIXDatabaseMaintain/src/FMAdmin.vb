@@ -1,0 +1,16 @@
+''' <summary>
+''' The repeat-password row, ItemContainer2, starts hidden.
+''' </summary>
+Public Class FMAdmin
+
+    Private Sub FMAdmin_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
+
+    End Sub
+
+    ''' <summary>
+    ''' Wired to xOK through Handles, whatever the method is called.
+    ''' </summary>
+    Private Sub ButtonItem1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles xOK.Click
+
+    End Sub
+End Class
