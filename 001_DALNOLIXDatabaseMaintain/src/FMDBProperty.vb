@@ -37,7 +37,7 @@ Public Class FMDBProperty
             End If
             Dim xObjectSelectItem = CType(xRecoveryMode.SelectedItem, ValueObject(Of [Enum]))
             If Convert.ToInt32(xObjectSelectItem.mValue) <> mDatabaseInfo.mRecoveryModel Then
-                xDatabaseDA.setDatabaseRecoveryModel(mDatabaseInfo, CInt(xObjectSelectItem.mValue))
+                xDatabaseDA.setDatabaseRecoveryModel(mDatabaseInfo, Convert.ToInt32(xObjectSelectItem.mValue))
             End If
             If xReadonly.Checked <> mDatabaseInfo.mReadonly Then
                 xDatabaseDA.setDatabaseReadWrite(mDatabaseInfo, IIf(xReadonly.Checked, EmDatabaseReadWrite.READ_ONLY, EmDatabaseReadWrite.READ_WRITE))

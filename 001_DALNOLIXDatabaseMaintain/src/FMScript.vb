@@ -100,7 +100,7 @@ Public Class FMScript
                 vResult.mResult = EMHandleResult.Success
             Catch vExp As Exception
                 vResult.mValue = vExp.Message
-                vResult.mResult = EMHandleResult.Failure
+                vResult.mResult = EMHandleResult.Fail
             Finally
                 If pOnlyParse Then
                     vDBAgent.executeNonQuery("SET PARSEONLY OFF")

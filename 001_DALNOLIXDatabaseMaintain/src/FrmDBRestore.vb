@@ -64,8 +64,8 @@ Public Class FrmDBRestore
                     Exit Sub
                 End If
                 Dim strMDFLogicName As String, strLDFLogicName As String
-                strMDFLogicName = xDT(0)("LogicalName")
-                strLDFLogicName = xDT(1)("LogicalName")
+                strMDFLogicName = xDT.Rows(0)("LogicalName")
+                strLDFLogicName = xDT.Rows(1)("LogicalName")
                 If Not mRestoreDB Is Nothing Then
                     xDatabaseFile = mRestoreDB.mDatabaseFileInfo.filename
                     ' ToLower runs first so that any case of ".mdf" matches, e.g.
@@ -74,8 +74,8 @@ Public Class FrmDBRestore
                     xLogName = mRestoreDB.mName
                 Else
                     Dim xFileInfo As FileInfo
-                    xDatabaseFile = xDT(0)("PhysicalName")
-                    xLogFile = xDT(1)("PhysicalName")
+                    xDatabaseFile = xDT.Rows(0)("PhysicalName")
+                    xLogFile = xDT.Rows(1)("PhysicalName")
                     ' Without a target database, the backup's data-file logical name becomes the
                     ' database name.
                     xLogName = strMDFLogicName
