@@ -1,0 +1,67 @@
+using System.Collections.Generic;
+using System.Data;
+using Mana.DBProxy.Common;
+using Mana.DBProxy.DBArmor;
+using Mana.ShareModuleV201;
+
+namespace Mana.DBProxy.Tests
+{
+    [DBTable("Item", mUseOriginalValue = true)]
+    public class Item : EntityBase
+    {
+        [DBField, DBKey, DBOrder(false, 1), DBReadSubset("short"), DBCondition("range", CompareType.Between)]
+        public int Id { get; set; }
+
+        [DBField, DBReadSubset("short"), DBCondition("named")]
+        public string Name { get; set; }
+
+        [DBField, DBUpdateSubset("price")]
+        public double Price { get; set; }
+    }
+
+    public class ItemDA : DbArmorBase<Item>
+    {
+        public ItemDA(string pConnectionString) : base(SupportDb.sqlServer, pConnectionString) { }
+    }
+
+    [DBTable("Animal")]
+    public class Animal : EntityBase
+    {
+        [DBField, DBKey]
+        public int Id { get; set; }
+
+        [DBField]
+        public string Name { get; set; }
+    }
+
+    [DBTable("Dog", mJoinParent = true)]
+    public class Dog : Animal
+    {
+        [DBField]
+        public string Breed { get; set; }
+    }
+
+    public class DogDA : DbArmorBase<Dog>
+    {
+        public DogDA(string pConnectionString) : base(SupportDb.sqlServer, pConnectionString) { }
+    }
+
+    /// <summary>
+    /// Linked to ItemDA: records each call; a delete check vetoes an item named "keep".
+    /// </summary>
+    [DBLink(typeof(ItemDA))]
+    public class ItemLink : IDBLink
+    {
+        public static readonly List<string> mCalls = new List<string>();
+
+        public void linkInsert(object pLinkSender, object pLinkData, IDbTransaction pTrans) { mCalls.Add("insert " + ((Item)pLinkData).Id); }
+        public void linkUpdate(object pLinkSender, object pLinkData, IDbTransaction pTrans) { mCalls.Add("update " + ((Item)pLinkData).Id); }
+        public void linkDelete(object pLinkSender, object pLinkData, IDbTransaction pTrans) { mCalls.Add("delete " + ((Item)pLinkData).Id); }
+        public void linkSelect(object pLinkSender, object pLinkData, IDbTransaction pTrans) { }
+        public string linkDeleteCheck(object pLinkSender, object pLinkData, IDbTransaction pTrans)
+        {
+            return ((Item)pLinkData).Name == "keep" ? "kept by link" : "";
+        }
+        public void Dispose() { }
+    }
+}
