@@ -24,5 +24,5 @@ for _ in $(seq 100); do
 done
 
 PACKAGES=$(dotnet nuget locals global-packages -l | sed 's/^global-packages: //')
-mono "$PACKAGES/xunit.runner.console/2.9.3/tools/net452/xunit.console.exe" \
+timeout 1800 mono "$PACKAGES/xunit.runner.console/2.9.3/tools/net452/xunit.console.exe" \
     tests/*/bin/Debug/net48/*.Tests.dll

@@ -5,7 +5,7 @@ Imports DevComponents.DotNetBar
 ''' The program's start form, shown and connected through its own dialog, as a user starts it.
 ''' </summary>
 Public Class MainFixture : Implements IDisposable
-    Public ReadOnly mMain As FMMain = Global.DALNOLIX.DatabaseMaintain.My.MyProject.Forms.FMMain
+    Public mMain As FMMain
 
     Public Shared Sub login(ByVal pDriver As FormDriver, ByVal pPassword As String)
         pDriver.expect(Of FMConnectDatabase)(
@@ -21,12 +21,15 @@ Public Class MainFixture : Implements IDisposable
     Public Sub New()
         Dim xDriver As New FormDriver
         login(xDriver, TestServer.builder("master").Password)
-        mMain.Show()
+        xDriver.run(Sub()
+                        mMain = Global.DALNOLIX.DatabaseMaintain.My.MyProject.Forms.FMMain
+                        mMain.Show()
+                    End Sub)
         xDriver.waitFor(Function() mMain.mCSBuilder IsNot Nothing)
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        mMain.Close()
+        FormDriver.onUi(Sub() mMain.Close())
     End Sub
 End Class
 
@@ -43,25 +46,41 @@ Public Class FMMainTests : Implements IClassFixture(Of MainFixture)
     ''' </summary>
     Private Function selectNew() As String
         Dim xName As String = TestServer.newDatabase()
-        mMain.loadDatabase()
+        reload()
         selectDatabase(xName)
         Return xName
     End Function
 
-    Private Sub selectDatabase(ByVal pName As String)
-        For Each xRow As DataGridViewRow In mMain.xDatabaseView.Rows
-            If CStr(xRow.Cells(0).Value) = pName Then mMain.xDatabaseView.CurrentCell = xRow.Cells(0)
-        Next
-        Assert.Equal(pName, CStr(mMain.xDatabaseView.CurrentRow.Cells(0).Value))
+    Private Sub reload()
+        FormDriver.onUi(Sub() mMain.loadDatabase())
     End Sub
 
-    Private Function shown(ByVal pName As String) As DataGridViewRow
-        Return mMain.xDatabaseView.Rows.Cast(Of DataGridViewRow).FirstOrDefault(Function(r) CStr(r.Cells(0).Value) = pName)
+    Private Sub selectDatabase(ByVal pName As String)
+        FormDriver.onUi(Sub()
+                            For Each xRow As DataGridViewRow In mMain.xDatabaseView.Rows
+                                If CStr(xRow.Cells(0).Value) = pName Then mMain.xDatabaseView.CurrentCell = xRow.Cells(0)
+                            Next
+                            Assert.Equal(pName, CStr(mMain.xDatabaseView.CurrentRow.Cells(0).Value))
+                        End Sub)
+    End Sub
+
+    ''' <summary>
+    ''' The texts of the database's row in the main form's list, Nothing when it is not listed.
+    ''' </summary>
+    Private Function shown(ByVal pName As String) As String()
+        Dim xValues As String() = Nothing
+        FormDriver.onUi(Sub()
+                            Dim xRow = mMain.xDatabaseView.Rows.Cast(Of DataGridViewRow).FirstOrDefault(Function(r) CStr(r.Cells(0).Value) = pName)
+                            If xRow IsNot Nothing Then xValues = xRow.Cells.Cast(Of DataGridViewCell).Select(Function(c) CStr(c.Value)).ToArray
+                        End Sub)
+        Return xValues
     End Function
 
+    ''' <summary>
+    ''' Clicks a command of the main form, on the UI thread as a user's click runs.
+    ''' </summary>
     Private Sub click(ByVal pItem As BaseItem)
-        pItem.RaiseClick()
-        mDriver.waitFor()
+        mDriver.run(Sub() pItem.RaiseClick())
     End Sub
 
     <Fact>
@@ -72,9 +91,9 @@ Public Class FMMainTests : Implements IClassFixture(Of MainFixture)
         MainFixture.login(mDriver, TestServer.builder("master").Password)
         click(mMain.xConnect)
         Assert.Contains("Login failed for user 'sa'", mDriver.mMessages.Single)
-        Assert.Equal("在线状态", shown(xName).Cells(1).Value)
-        Assert.Equal("多用户", shown(xName).Cells(2).Value)
-        Assert.True(CDbl(shown(xName).Cells(6).Value) > 0)
+        Assert.Equal("在线状态", shown(xName)(1))
+        Assert.Equal("多用户", shown(xName)(2))
+        Assert.True(CDbl(shown(xName)(6)) > 0)
         Assert.Contains(mMain.mDatabaseList, Function(p) p.mName = xName)
     End Sub
 
@@ -89,7 +108,7 @@ Public Class FMMainTests : Implements IClassFixture(Of MainFixture)
             End Sub)
         click(mMain.xProperty)
         Assert.True(TestServer.find(xName).mIsAutoShrink)
-        Assert.Equal("简单", shown(xName).Cells(3).Value)
+        Assert.Equal("简单", shown(xName)(3))
     End Sub
 
     <Fact>
@@ -100,7 +119,7 @@ Public Class FMMainTests : Implements IClassFixture(Of MainFixture)
                            Tuple.Create(mMain.xRestrictedUser, "限制用户", 2), Tuple.Create(mMain.xMultiUser, "多用户", 2)}
             selectDatabase(xName)
             click(xCase.Item1)
-            Assert.Equal(xCase.Item2, shown(xName).Cells(xCase.Item3).Value)
+            Assert.Equal(xCase.Item2, shown(xName)(xCase.Item3))
         Next
     End Sub
 
@@ -125,7 +144,7 @@ Public Class FMMainTests : Implements IClassFixture(Of MainFixture)
         Assert.Equal(5, TestServer.execute(xName, "SELECT COUNT(*) FROM Thing"))
 
         TestServer.execute("master", "DROP DATABASE [" & xName & "]")
-        mMain.loadDatabase()
+        reload()
         restore(mMain.xRestoreNew, xBackup)
         Assert.NotNull(shown(xName))
         Assert.Equal(5, TestServer.execute(xName, "SELECT COUNT(*) FROM Thing"))
@@ -162,7 +181,7 @@ Public Class FMMainTests : Implements IClassFixture(Of MainFixture)
                     f.xAttach.RaiseClick()
                 End Sub)
             click(mMain.xAttach)
-            Assert.Equal("在线状态", shown(xName).Cells(1).Value)
+            Assert.Equal("在线状态", shown(xName)(1))
             Assert.True(File.Exists(xLog))
         Next
     End Sub
