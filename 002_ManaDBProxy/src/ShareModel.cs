@@ -33,15 +33,16 @@ namespace Mana.Encrypt
             Des
         }
 
-        private readonly MEEncryptionType _Type;
         private readonly string _Text;
 
         public string KeyBase64 { get; set; }
         public string IVBase64 { get; set; }
 
+        /// <summary>
+        /// Des is the only kind.
+        /// </summary>
         public MESymmetric(MEEncryptionType pType)
         {
-            _Type = pType;
         }
 
         public MESymmetric(MEEncryptionType pType, string pText)

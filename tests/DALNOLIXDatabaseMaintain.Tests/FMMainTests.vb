@@ -217,6 +217,10 @@ Public Class FMMainTests : Implements IClassFixture(Of MainFixture)
     <Fact>
     Public Sub ScriptIsExecutedAndParsedOnTheSelectedDatabase()
         Dim xName As String = selectNew()
+        Dim xScripts As String = Path.Combine(Global.DALNOLIX.DatabaseMaintain.My.MyProject.Application.Info.DirectoryPath, "Scripts")
+        Directory.CreateDirectory(xScripts)
+        File.WriteAllText(Path.Combine(xScripts, "one.eds"), Convert.ToBase64String({1, 2, 3, 4, 5, 6, 7, 8}))
+        mDriver.expectMessage()
         mDriver.expect(Of FMScript)(
             Sub(f)
                 f.xScriptText.Text = "INSERT INTO Thing (Id, Name) VALUES (6, 'f'); UPDATE Thing SET Name = 'z' WHERE Id < 3"
@@ -237,8 +241,9 @@ Public Class FMMainTests : Implements IClassFixture(Of MainFixture)
         mDriver.expectMessage()
         mDriver.expect(Of FMScript)(Sub(f) f.xClose.RaiseClick())
         click(mMain.xScript)
-        Assert.Equal({"执行成功,影响语句为3条!", "脚本正确,可以执行!"}, mDriver.mMessages.Take(2).ToArray)
-        Assert.StartsWith("脚本有错误：", mDriver.mMessages(2))
+        Directory.Delete(xScripts, True)
+        Assert.Equal({"无效的脚本文件", "执行成功,影响语句为3条!", "脚本正确,可以执行!"}, mDriver.mMessages.Take(3).ToArray)
+        Assert.StartsWith("脚本有错误：", mDriver.mMessages(3))
         Assert.Equal(6, TestServer.execute(xName, "SELECT COUNT(*) FROM Thing"))
     End Sub
 

@@ -12,7 +12,7 @@ Public Class FormDriver
     Private ReadOnly mSteps As New Queue(Of KeyValuePair(Of Func(Of Form, Boolean), Action(Of Form)))
     Private mTimer As System.Windows.Forms.Timer
     Private mWaitingSince As Date
-    Private mTimedOut As Boolean
+    Private mTimedOut As String
     Public ReadOnly mMessages As New List(Of String)
 
     Private Shared Function startUi() As Control
@@ -79,7 +79,7 @@ Public Class FormDriver
             Exit Sub
         End If
         If Now > mWaitingSince.AddSeconds(30) Then
-            mTimedOut = True
+            mTimedOut = mSteps.Count & " steps left, open: " & String.Join(", ", xForms.Where(Function(f) f.Modal).Select(Function(f) f.Text))
             mSteps.Clear()
             For Each xForm As Form In xForms.Where(Function(f) f.Modal)
                 xForm.BeginInvoke(Sub() xForm.DialogResult = DialogResult.Cancel)
@@ -117,7 +117,7 @@ Public Class FormDriver
         Dim xEnd As Date = Now.AddSeconds(30)
         Dim xDone As Boolean = False
         While Not xDone
-            Assert.False(mTimedOut OrElse Now > xEnd, "timed out with " & mSteps.Count & " dialog steps left")
+            Assert.True(mTimedOut Is Nothing AndAlso Now < xEnd, "timed out: " & mTimedOut)
             Thread.Sleep(50)
             onUi(Sub() xDone = mSteps.Count = 0 AndAlso (pDone Is Nothing OrElse pDone()))
         End While

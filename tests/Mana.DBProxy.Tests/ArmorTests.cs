@@ -24,7 +24,7 @@ namespace Mana.DBProxy.Tests
 
     public class ArmorTests
     {
-        private const string Unused = "Data Source=127.0.0.1,1;User ID=sa;Password=x";
+        private const string Unused = "Data Source=none;User ID=sa;Password=x";
 
         [Fact]
         public void ArmorPassesTheStrongNameGateAndReadsItsMapping()
