@@ -20,7 +20,7 @@ Public Class DADatabasePrincipals : Inherits DbArmorBase(Of ETDatabasePrincipals
 
 
     ''' <summary>
-    ''' Lists entries whose principal_id is 4 and type is "S".
+    ''' Lists the SQL users after the four built-in principals: principal_id above 4 and type "S".
     ''' </summary>
     Public Function getUserAccount() As DBList(Of ETDatabasePrincipals)
         Me.mCondition.principal_id = 4
