@@ -302,9 +302,7 @@ namespace Mana.DBProxy
                 switch (lItem.mCompareType)
                 {
                     case CompareType.Between:
-                    case CompareType.NotBetween:
-                        bool lNot = lItem.mNot || lItem.mCompareType == CompareType.NotBetween;
-                        lWhere.Append(lField + (lNot ? " NOT BETWEEN " : " BETWEEN ") + addParameter(lItem.mValue) + " AND " + addParameter(lItem.mValue2));
+                        lWhere.Append(lField + (lItem.mNot ? " NOT BETWEEN " : " BETWEEN ") + addParameter(lItem.mValue) + " AND " + addParameter(lItem.mValue2));
                         break;
                     case CompareType.Equal:
                     case CompareType.NotEqual:
