@@ -8,7 +8,7 @@ dotnet build BackEnd.sln -nologo -v q
 export BACKEND_SQL_PORT=${BACKEND_SQL_PORT:-14377}
 export BACKEND_SQL_SERVER="127.0.0.1,$BACKEND_SQL_PORT"
 export BACKEND_SQL_PASSWORD="Test#$RANDOM$RANDOM"
-DATA=$(mktemp -d /tmp/backend-sql-XXXXXX | tr '[:upper:]' '[:lower:]')
+DATA=/tmp/backend-sql-$$-$RANDOM
 mkdir -p "$DATA"
 dotnet stubs/SqlServer/bin/Debug/net10.0/SqlServerStandIn.dll --port "$BACKEND_SQL_PORT" \
     --data "$DATA" --sa-password "$BACKEND_SQL_PASSWORD" > "$DATA.log" 2>&1 &
