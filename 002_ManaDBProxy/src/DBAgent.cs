@@ -417,7 +417,7 @@ namespace Mana.DBProxy
         internal void clearQuery()
         {
             clearElement();
-            clearSelect();
+            _Select.Clear();
             _Orders.Clear();
         }
         #endregion
