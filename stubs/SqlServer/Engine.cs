@@ -234,7 +234,7 @@ CREATE TABLE INFORMATION_SCHEMA.TABLES (TABLE_CATALOG nvarchar(128), TABLE_SCHEM
     void RefreshViews()
     {
         List<DbEntry> dbs; List<Session> ss;
-        lock (srv) { dbs = Cat.C.Databases.OrderBy(d => d.Id).ToList(); ss = srv.Sessions.Where(s => s.Db != null).ToList(); }
+        lock (srv) { dbs = Cat.C.Databases.OrderBy(d => d.Id).ToList(); ss = srv.Live.Where(s => s.Db != null).ToList(); }
         SetQueryOnly(false);
         void Q(string sql, params object[] vals)
         {

@@ -57,6 +57,8 @@ class Server
     public List<Session> Sessions = new();
     int nextSpid = 51;
     public int NewSpid() { lock (this) return nextSpid++; }
+    /// <summary>The sessions whose client has not closed its connection, even if their loop has not seen it yet.</summary>
+    public IEnumerable<Session> Live => Sessions.Where(s => s.Alive);
     public IEnumerable<Session> Using(string db, Session except) =>
-        Sessions.Where(s => s != except && string.Equals(s.Db, db, StringComparison.OrdinalIgnoreCase));
+        Live.Where(s => s != except && string.Equals(s.Db, db, StringComparison.OrdinalIgnoreCase));
 }

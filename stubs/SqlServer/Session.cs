@@ -17,6 +17,11 @@ partial class Session
     Catalog Cat => srv.Cat;
 
     public Session(Server s, TcpClient c) { srv = s; tcp = c; }
+    /// <summary>False once the client has closed: the socket reads as ready with nothing to read.</summary>
+    public bool Alive
+    {
+        get { try { return !(tcp.Client.Poll(0, SelectMode.SelectRead) && tcp.Client.Available == 0); } catch { return false; } }
+    }
 
     public void Run()
     {
