@@ -125,6 +125,26 @@ class Catalog
         cmd.ExecuteNonQuery();
     }
 
+    /// <summary>Writes the database options into its data file, where attach and restore find them again.</summary>
+    public static void WriteOptions(string mdf, DbEntry d)
+    {
+        using var c = Open(mdf); using var cmd = c.CreateCommand();
+        cmd.CommandText = @"CREATE TABLE IF NOT EXISTS __options (recovery INTEGER, user_access INTEGER, read_only INTEGER, auto_shrink INTEGER);
+            DELETE FROM __options; INSERT INTO __options VALUES (@r, @u, @ro, @s)";
+        cmd.Parameters.AddWithValue("@r", d.Recovery); cmd.Parameters.AddWithValue("@u", d.UserAccess);
+        cmd.Parameters.AddWithValue("@ro", d.ReadOnly); cmd.Parameters.AddWithValue("@s", d.AutoShrink);
+        cmd.ExecuteNonQuery();
+    }
+
+    /// <summary>Takes the options that the data file keeps; a file without them leaves the defaults.</summary>
+    public static void ReadOptions(string mdf, DbEntry d)
+    {
+        using var c = Open(mdf); using var cmd = c.CreateCommand();
+        cmd.CommandText = "SELECT recovery, user_access, read_only, auto_shrink FROM __options";
+        try { using var rd = cmd.ExecuteReader(); if (!rd.Read()) return; d.Recovery = rd.GetInt32(0); d.UserAccess = rd.GetInt32(1); d.ReadOnly = rd.GetBoolean(2); d.AutoShrink = rd.GetBoolean(3); }
+        catch (SqliteException) { } // no such table: a file that never left this server
+    }
+
     public static string StateDesc(int s) => s switch { 0 => "ONLINE", 1 => "RESTORING", 2 => "RECOVERING", 3 => "RECOVERY_PENDING", 4 => "SUSPECT", 5 => "EMERGENCY", 6 => "OFFLINE", _ => "UNKNOWN" };
     public static string AccessDesc(int a) => a switch { 1 => "SINGLE_USER", 2 => "RESTRICTED_USER", _ => "MULTI_USER" };
     public static string RecoveryDesc(int r) => r switch { 2 => "BULK_LOGGED", 3 => "SIMPLE", _ => "FULL" };

@@ -14,9 +14,6 @@ class BackupHeader
     public string LogLogical { get; set; }
     public string Mdf { get; set; }
     public string Ldf { get; set; }
-    public int Recovery { get; set; }
-    public bool AutoShrink { get; set; }
-    public bool ReadOnly { get; set; }
     public DateTime Date { get; set; }
 }
 
@@ -136,11 +133,11 @@ partial class Session
         {
             using (var c = Catalog.Open(Cat.Local(d.Mdf)))
             using (var cmd = c.CreateCommand()) { cmd.CommandText = "VACUUM INTO @f"; cmd.Parameters.AddWithValue("@f", tmp); cmd.ExecuteNonQuery(); }
+            Catalog.WriteOptions(tmp, d);
             var mdf = File.ReadAllBytes(tmp);
             var ldfPath = Cat.Local(d.Ldf);
             var ldf = File.Exists(ldfPath) ? File.ReadAllBytes(ldfPath) : Array.Empty<byte>();
-            var h = new BackupHeader { Database = d.Name, DataLogical = d.DataLogical, LogLogical = d.LogLogical, Mdf = d.Mdf, Ldf = d.Ldf,
-                Recovery = d.Recovery, AutoShrink = d.AutoShrink, ReadOnly = d.ReadOnly, Date = DateTime.Now };
+            var h = new BackupHeader { Database = d.Name, DataLogical = d.DataLogical, LogLogical = d.LogLogical, Mdf = d.Mdf, Ldf = d.Ldf, Date = DateTime.Now };
             using (var bw = new BinaryWriter(File.Create(target)))
             {
                 bw.Write(BackupMagic); bw.Write(JsonSerializer.Serialize(h));
@@ -216,8 +213,9 @@ partial class Session
             else { d = new DbEntry { Name = name, Id = Cat.NextId() }; Cat.C.Databases.Add(d); }
             File.WriteAllBytes(mdfLocal, mdf); File.WriteAllBytes(ldfLocal, ldf);
             d.Mdf = mdfTo; d.Ldf = ldfTo; d.DataLogical = h.DataLogical; d.LogLogical = h.LogLogical;
-            d.Recovery = h.Recovery; d.AutoShrink = h.AutoShrink; d.ReadOnly = h.ReadOnly;
-            d.State = norecovery ? 1 : 0; d.UserAccess = 0; d.Created = DateTime.Now;
+            d.Recovery = 1; d.AutoShrink = d.ReadOnly = false; d.UserAccess = 0;
+            Catalog.ReadOptions(mdfLocal, d);
+            d.State = norecovery ? 1 : 0; d.Created = DateTime.Now;
             Cat.Save();
         }
         int pages = mdf.Length / 8192 + 1;
@@ -332,6 +330,7 @@ partial class Session
                     var d = Cat.Find(dbn) ?? throw new SqlErr(15010, $"The database '{dbn}' does not exist. Supply a valid database name. To see available databases, use sys.databases.");
                     if (d.Id <= 4) throw new SqlErr(7940, "System databases master, model, msdb, and tempdb cannot be detached.");
                     if (srv.Using(d.Name, null).Any()) throw new SqlErr(3703, $"Cannot detach the database '{d.Name}' because it is currently in use.");
+                    Catalog.WriteOptions(Cat.Local(d.Mdf), d);
                     Cat.C.Databases.Remove(d); Cat.Save();
                 }
                 break;
@@ -447,6 +446,7 @@ partial class Session
             }
             var d = new DbEntry { Name = name, Id = Cat.NextId(), DataLogical = name, LogLogical = name + "_log", Mdf = mdf, Ldf = ldf };
             Cat.EnsureFiles(d);
+            Catalog.ReadOptions(mdfLocal, d);
             Cat.C.Databases.Add(d); Cat.Save();
         }
     }

@@ -141,6 +141,8 @@ partial class Session
         try
         {
             while (!r.End && r.B() is byte b && (b == 0x80 || b == 0xFF) == false) { r.Pos--; ps.Add(r.Param()); }
+            if (ps.Count > 2100)
+                throw new SqlErr(8003, "The incoming request has too many parameters. The server supports a maximum of 2100 parameters. Reduce the number of parameters and resend the request.");
             CallProc(proc, ps);
         }
         catch (Exception e)

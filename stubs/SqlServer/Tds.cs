@@ -288,6 +288,12 @@ class TdsReader
                     if (!text) return (name, b);
                     return (name, t == 0xE7 || t == 0xEF ? Encoding.Unicode.GetString(b) : Encoding.Latin1.GetString(b));
                 }
+            case 0x23: case 0x63:
+                {
+                    I32(); Take(5); int n = I32(); if (n == -1) return (name, null);
+                    var b = Take(n);
+                    return (name, t == 0x63 ? Encoding.Unicode.GetString(b) : Encoding.Latin1.GetString(b));
+                }
             default: throw new SqlErr(8016, $"The incoming tabular data stream (TDS) remote procedure call (RPC) protocol stream is incorrect. Parameter \"{name}\": type 0x{t:X2} is not served by this stand-in.");
         }
     }
