@@ -55,9 +55,8 @@ namespace Mana.DBProxy
         private readonly List<DbParameter> _PendingParameters = new List<DbParameter>();
         private readonly List<DbParameter> _BatchParameters = new List<DbParameter>();
         private readonly StringBuilder _Batch = new StringBuilder();
+        private readonly List<KeyValuePair<string, List<DbParameter>>> _Batches = new List<KeyValuePair<string, List<DbParameter>>>();
         private int _ParameterIndex;
-        private bool _FlushTran;
-        private int _FlushAffected;
 
         public ConnectionManager mConnectionManager;
         public List<DBFieldValue> parameters = new List<DBFieldValue>();
@@ -67,6 +66,10 @@ namespace Mana.DBProxy
         public string mySecondObjectName;
         public bool mJoinParent;
         public string mJoinTarget;
+        /// <summary>
+        /// The columns that a joined entity's parent table holds.
+        /// </summary>
+        public ICollection<string> mParentFields = new string[0];
         public int affectedRecord { get; set; }
 
         public DBAgent(SupportDb pDbType)
@@ -287,7 +290,7 @@ namespace Mana.DBProxy
         {
             if (pQualify && mJoinParent && !pField.Contains("."))
             {
-                pField = objectName + "." + pField;
+                pField = (mParentFields.Contains(pField) ? mySecondObjectName : objectName) + "." + pField;
             }
             return quoteName(pField);
         }
@@ -424,25 +427,26 @@ namespace Mana.DBProxy
 
         #region 执行
         /// <summary>
-        /// Queues a statement with the parameters built for it. With pSubmit, the statements
-        /// queued so far run first, inside a transaction that the next executeSqlString ends.
+        /// Queues a statement with the parameters built for it. With pSubmit, it starts a new
+        /// batch; every batch runs when executeSqlString runs.
         /// </summary>
         public void addSqlString(string pSql, bool pSubmit)
         {
-            if (pSubmit && _Batch.Length > 0)
+            if (pSubmit)
             {
-                if (dbTran == null)
-                {
-                    beginTransaction();
-                    _FlushTran = true;
-                }
-                _FlushAffected += runBatch();
+                closeBatch();
             }
             addSqlString(pSql);
         }
 
         public void addSqlString(string pSql)
         {
+            // SQL Server takes 2100 parameters in a request, the statement and its parameter
+            // declarations among them.
+            if (_BatchParameters.Count + _PendingParameters.Count > 2098)
+            {
+                closeBatch();
+            }
             _Batch.AppendLine(pSql.TrimEnd().TrimEnd(';') + ";");
             _BatchParameters.AddRange(_PendingParameters);
             _PendingParameters.Clear();
@@ -464,20 +468,33 @@ namespace Mana.DBProxy
             return lCommand;
         }
 
-        private int runBatch()
+        private void closeBatch()
         {
-            string lSql = _Batch.ToString();
-            List<DbParameter> lParameters = new List<DbParameter>(_BatchParameters);
+            if (_Batch.Length > 0)
+            {
+                _Batches.Add(new KeyValuePair<string, List<DbParameter>>(_Batch.ToString(), new List<DbParameter>(_BatchParameters)));
+            }
             _Batch.Clear();
             _BatchParameters.Clear();
-            if (lSql.Length == 0)
+        }
+
+        /// <summary>
+        /// Runs the queued batches in order; pScalar counts the first value each one selects
+        /// instead of its rows.
+        /// </summary>
+        private int runBatch(bool pScalar = false)
+        {
+            closeBatch();
+            int lAffected = 0;
+            foreach (KeyValuePair<string, List<DbParameter>> lBatch in _Batches)
             {
-                return 0;
+                using (DbCommand lCommand = createCommand(lBatch.Key, lBatch.Value))
+                {
+                    lAffected += pScalar ? Convert.ToInt32(lCommand.ExecuteScalar()) : lCommand.ExecuteNonQuery();
+                }
             }
-            using (DbCommand lCommand = createCommand(lSql, lParameters))
-            {
-                return lCommand.ExecuteNonQuery();
-            }
+            _Batches.Clear();
+            return lAffected;
         }
 
         /// <summary>
@@ -487,12 +504,21 @@ namespace Mana.DBProxy
         /// </summary>
         public int executeSqlString(bool pUseTran, bool pDisableTran)
         {
-            return execute(runBatch, pUseTran && !pDisableTran);
+            return execute(() => runBatch(), pUseTran && !pDisableTran);
         }
 
         public int executeSqlString(bool pUseTran)
         {
             return executeSqlString(pUseTran, false);
+        }
+
+        /// <summary>
+        /// Runs the queued insert as executeSqlString does and returns the identity it created.
+        /// </summary>
+        public int executeInsertIdentity(bool pUseTran)
+        {
+            addSqlString("SELECT CAST(SCOPE_IDENTITY() AS int)");
+            return execute(() => runBatch(true), pUseTran);
         }
 
         public int executeNonQuery(string pSql)
@@ -508,25 +534,18 @@ namespace Mana.DBProxy
 
         private int execute(Func<int> pRun, bool pUseTran)
         {
-            bool lOwnTran = _FlushTran;
-            int lAffected = _FlushAffected;
-            _FlushTran = false;
-            _FlushAffected = 0;
+            bool lOwnTran = false;
             try
             {
                 if (dbTran != null)
                 {
-                    lAffected += pRun();
-                    if (lOwnTran)
-                    {
-                        commitTransaction(true);
-                    }
+                    affectedRecord = pRun();
                 }
                 else if (pUseTran)
                 {
                     lOwnTran = true;
                     beginTransaction();
-                    lAffected += pRun();
+                    affectedRecord = pRun();
                     commitTransaction(true);
                 }
                 else
@@ -534,15 +553,14 @@ namespace Mana.DBProxy
                     openConnection();
                     try
                     {
-                        lAffected += pRun();
+                        affectedRecord = pRun();
                     }
                     finally
                     {
                         closeConnection();
                     }
                 }
-                affectedRecord = lAffected;
-                return lAffected;
+                return affectedRecord;
             }
             catch
             {
@@ -556,6 +574,7 @@ namespace Mana.DBProxy
             {
                 _Batch.Clear();
                 _BatchParameters.Clear();
+                _Batches.Clear();
             }
         }
 

@@ -19,7 +19,7 @@ namespace Mana.DBProxy.Tests
         public ArmorServerTests(ServerFixture pServer)
         {
             mServer = pServer;
-            ServerFixture.execute(mServer.mDatabase, "DELETE FROM Item; DELETE FROM Animal; DELETE FROM Dog;"
+            ServerFixture.execute(mServer.mDatabase, "DELETE FROM Item; DELETE FROM Animal; DELETE FROM Dog; DELETE FROM Note;"
                 + "INSERT INTO Item (Id, Name, Price) VALUES (1, 'a', 1.5), (2, 'b', 2.5), (3, 'c', 3.5)");
         }
 
@@ -103,6 +103,40 @@ namespace Mana.DBProxy.Tests
         }
 
         [Fact]
+        public void ALongListIsOneTransactionInBatchesUnderTheParameterLimit()
+        {
+            using (ItemDA lDA = new ItemDA(mServer.mConnectionString))
+            {
+                List<Item> lFailing = Enumerable.Range(100, 1100).Select(i => new Item { Id = i, Name = "n" + i }).ToList();
+                lFailing.Add(new Item { Id = 100 });
+                SuccessFailResult<int> lResult = lDA.insertAllAndSubmit(lFailing);
+                Assert.Equal(EMSuccessFail.fail, lResult.mResult);
+                Assert.Contains("duplicate key", lResult.mInfo);
+                Assert.Null(lDA.mDBAgent.dbTran);
+                Assert.Equal(3, Convert.ToInt32(mServer.scalar("SELECT COUNT(*) FROM Item")));
+                List<Item> lLong = Enumerable.Range(100, 800).Select(i => new Item { Id = i, Name = "n" + i, Price = i }).ToList();
+                Assert.Equal(EMSuccessFail.success, lDA.insertAllAndSubmit(lLong).mResult);
+                Assert.Equal(803, Convert.ToInt32(mServer.scalar("SELECT COUNT(*) FROM Item")));
+            }
+        }
+
+        [Fact]
+        public void AnInsertGivesTheEntityItsIdentityForTheUpdate()
+        {
+            using (NoteDA lDA = new NoteDA(mServer.mConnectionString))
+            {
+                lDA.insertAndSubmit(new Note { Body = "first" });
+                Note lNote = new Note { Body = "a" };
+                SuccessFailResult<int> lResult = lDA.insertAndSubmit(lNote);
+                Assert.Equal(Convert.ToInt32(mServer.scalar("SELECT MAX(Id) FROM Note")), lNote.Id);
+                Assert.Equal(lNote.Id, lResult.mValue);
+                lNote.Body = "b";
+                Assert.Equal(EMSuccessFail.success, lDA.updateAndSubmit(lNote).mResult);
+                Assert.Equal("b", mServer.scalar("SELECT Body FROM Note WHERE Id = " + lNote.Id));
+            }
+        }
+
+        [Fact]
         public void ParentAndChildTablesAreWrittenAndReadTogether()
         {
             using (DogDA lDA = new DogDA(mServer.mConnectionString))
@@ -110,8 +144,11 @@ namespace Mana.DBProxy.Tests
                 Dog lDog = new Dog { Id = 1, Name = "rex", Breed = "lab" };
                 Assert.Equal(EMSuccessFail.success, lDA.insertAndSubmit(lDog).mResult);
                 Assert.Equal("rex", mServer.scalar("SELECT Name FROM Animal WHERE Id = 1"));
-                Dog lRead = lDA.mFunctions.getAllList("").Single();
-                Assert.Equal("rex", lRead.Name);
+                lDA.insertAndSubmit(new Dog { Id = 2, Name = "ace" });
+                Assert.Equal("唯一字段的值已存在", lDA.insertAndSubmit(new Dog { Id = 3, Name = "ace" }).mInfo);
+                Assert.Equal(new[] { "ace", "rex" }, lDA.mFunctions.getAllList("").Select(p => p.Name).ToArray());
+                lDA.mCondition.Name = "rex";
+                Dog lRead = lDA.mFunctions.getDBListByCondition("name").Single();
                 Assert.Equal("lab", lRead.Breed);
                 lRead.Name = "max";
                 lRead.Breed = "pug";
@@ -119,8 +156,8 @@ namespace Mana.DBProxy.Tests
                 Assert.Equal("max", mServer.scalar("SELECT Name FROM Animal WHERE Id = 1"));
                 Assert.Equal("pug", mServer.scalar("SELECT Breed FROM Dog WHERE Id = 1"));
                 Assert.Equal(EMSuccessFail.success, lDA.deleteAndSubmit(lRead).mResult);
-                Assert.Equal(0, Convert.ToInt32(mServer.scalar("SELECT COUNT(*) FROM Animal")));
-                Assert.Equal(0, Convert.ToInt32(mServer.scalar("SELECT COUNT(*) FROM Dog")));
+                Assert.Equal(0, Convert.ToInt32(mServer.scalar("SELECT COUNT(*) FROM Animal WHERE Id = 1")));
+                Assert.Equal(0, Convert.ToInt32(mServer.scalar("SELECT COUNT(*) FROM Dog WHERE Id = 1")));
             }
         }
 

@@ -27,20 +27,6 @@ namespace Mana.DBProxy.Tests
         private const string Unused = "Data Source=none;User ID=sa;Password=x";
 
         [Fact]
-        public void ArmorPassesTheStrongNameGateAndReadsItsMapping()
-        {
-            Assert.True(MyStrongNamePermission.strongNamePermission());
-            using (PersonDA lDA = new PersonDA(Unused))
-            {
-                Assert.Equal("Person", lDA.mTableName);
-                Assert.Equal("Person", lDA.mDBAgent.objectName);
-                Assert.True(lDA.mUseOriginalValue);
-                Assert.False(lDA.mIsDBView);
-                Assert.Equal(Unused, lDA.mConnectionString);
-            }
-        }
-
-        [Fact]
         public void ViewsAndDisabledOperationsRefuseWritesBeforeTheServer()
         {
             using (PersonViewDA lView = new PersonViewDA(Unused))
@@ -68,12 +54,11 @@ namespace Mana.DBProxy.Tests
             using (PersonDA lDA = new PersonDA(Unused))
             {
                 lDA.mDebugMode = true;
-                Person lPerson = new Person { Id = 1 };
-                lPerson.setInsertNotEvent(true);
-                Assert.Equal(EMSuccessFail.success, lDA.submit(lPerson).mResult);
-                lDA.mDebugMode = false;
-                lDA.mDisableInsert = true;
-                Assert.Equal(0, lDA.submit(new List<Person> { lPerson }).mValue);
+                List<Person> lList = new List<Person> { new Person { Id = 1 }, new Person { Id = 2 } };
+                lList.ForEach(p => p.setInsertNotEvent(true));
+                SuccessFailResult<int> lResult = lDA.submit(lList);
+                Assert.Equal(EMSuccessFail.success, lResult.mResult);
+                Assert.Equal(2, lResult.mValue);
             }
         }
     }

@@ -30,7 +30,7 @@ namespace Mana.DBProxy.Tests
         [DBField, DBKey]
         public int Id { get; set; }
 
-        [DBField]
+        [DBField, DBOrder(true, 1), DBCondition("name"), DBUnique]
         public string Name { get; set; }
     }
 
@@ -44,6 +44,21 @@ namespace Mana.DBProxy.Tests
     public class DogDA : DbArmorBase<Dog>
     {
         public DogDA(string pConnectionString) : base(SupportDb.sqlServer, pConnectionString) { }
+    }
+
+    [DBTable("Note")]
+    public class Note : EntityBase
+    {
+        [DBField(mAutoIdentity = true), DBKey]
+        public int Id { get; set; }
+
+        [DBField]
+        public string Body { get; set; }
+    }
+
+    public class NoteDA : DbArmorBase<Note>
+    {
+        public NoteDA(string pConnectionString) : base(SupportDb.sqlServer, pConnectionString) { }
     }
 
     /// <summary>

@@ -37,7 +37,8 @@ namespace Mana.DBProxy.Tests
             execute("master", "CREATE DATABASE [" + mDatabase + "]");
             execute(mDatabase, "CREATE TABLE Item (Id int PRIMARY KEY, Name nvarchar(50), Price float);"
                 + "CREATE TABLE Animal (Id int PRIMARY KEY, Name nvarchar(50));"
-                + "CREATE TABLE Dog (Id int PRIMARY KEY, Breed nvarchar(50))");
+                + "CREATE TABLE Dog (Id int PRIMARY KEY, Breed nvarchar(50));"
+                + "CREATE TABLE Note (Id int IDENTITY(1,1) PRIMARY KEY, Body nvarchar(50))");
         }
 
         public static void execute(string pDatabase, string pSql)

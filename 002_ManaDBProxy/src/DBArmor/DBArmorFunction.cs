@@ -3,6 +3,7 @@ using System.Collections.Generic;
 using System.Data;
 using System.Data.Common;
 using System.Linq;
+using System.Reflection;
 using System.Security;
 using System.Security.Permissions;
 using Mana.ShareModuleV201;
@@ -16,15 +17,28 @@ namespace Mana.DBProxy.DBArmor
     public class DBArmorFunction<T> where T : EntityBase, new()
     {
         protected DbArmorBase<T> mArmor;
+        private readonly string[] _ParentFields;
+        private readonly PropertyInfo _Identity;
 
         public DBArmorFunction(DbArmorBase<T> pArmor)
         {
             mArmor = pArmor;
+            // As DbArmorBase names them: a field declared on the parent class of a joined entity
+            // is a column of the parent table.
+            _ParentFields = typeof(T).GetProperties().Where(p => p.DeclaringType == typeof(T).BaseType)
+                .Select(p => new { p, a = (DBFieldAttribute)Attribute.GetCustomAttribute(p, typeof(DBFieldAttribute)) })
+                .Where(p => p.a != null).Select(p => string.IsNullOrEmpty(p.a.mDBFiledName) ? p.p.Name : p.a.mDBFiledName).ToArray();
+            _Identity = typeof(T).GetProperties().FirstOrDefault(p => p.CanWrite
+                && Attribute.GetCustomAttribute(p, typeof(DBFieldAttribute)) is DBFieldAttribute a && a.mAutoIdentity);
         }
 
         private DBAgent agent
         {
-            get { return mArmor.mDBAgent; }
+            get
+            {
+                mArmor.mDBAgent.mParentFields = _ParentFields;
+                return mArmor.mDBAgent;
+            }
         }
 
         #region 读取
@@ -132,7 +146,7 @@ namespace Mana.DBProxy.DBArmor
         #region 写入
         public virtual bool insertByKey(T pData, bool pRaiseEvent, bool pNotCheckKeyExist, bool pUseTran)
         {
-            return write(pData, pRaiseEvent, pUseTran, DataRowState.Added, () =>
+            return write(pData, pRaiseEvent, pUseTran, DataRowState.Added, _Identity, () =>
             {
                 if (!pNotCheckKeyExist && existByKey(pData))
                 {
@@ -166,7 +180,7 @@ namespace Mana.DBProxy.DBArmor
 
         public virtual bool updateByKey(T pData, bool pRaiseEvent, string pSubsetName)
         {
-            return write(pData, pRaiseEvent, false, DataRowState.Modified, () =>
+            return write(pData, pRaiseEvent, false, DataRowState.Modified, null, () =>
             {
                 if (uniqueUsed(pData))
                 {
@@ -205,7 +219,7 @@ namespace Mana.DBProxy.DBArmor
 
         public virtual bool deleteByKey(T pData, bool pRaiseEvent)
         {
-            return write(pData, pRaiseEvent, false, DataRowState.Deleted, () =>
+            return write(pData, pRaiseEvent, false, DataRowState.Deleted, null, () =>
             {
                 agent.clearElement();
                 mArmor.addKeyCondition(pData);
@@ -220,8 +234,9 @@ namespace Mana.DBProxy.DBArmor
 
         /// <summary>
         /// Queues the statements through pQueue and runs them; an error becomes false with info.
+        /// An insert sets pIdentity to the identity it created, which is then the affected record.
         /// </summary>
-        private bool write(T pData, bool pRaiseEvent, bool pUseTran, DataRowState pState, Func<bool> pQueue)
+        private bool write(T pData, bool pRaiseEvent, bool pUseTran, DataRowState pState, PropertyInfo pIdentity, Func<bool> pQueue)
         {
             try
             {
@@ -229,7 +244,14 @@ namespace Mana.DBProxy.DBArmor
                 {
                     return false;
                 }
-                agent.executeSqlString(pUseTran);
+                if (pIdentity == null)
+                {
+                    agent.executeSqlString(pUseTran);
+                }
+                else
+                {
+                    pIdentity.SetValue(pData, Convert.ChangeType(agent.executeInsertIdentity(pUseTran), pIdentity.PropertyType), null);
+                }
             }
             catch (Exception ex)
             {
