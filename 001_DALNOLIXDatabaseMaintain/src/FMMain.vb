@@ -13,17 +13,21 @@ Public Class FMMain
     End Sub
 
     ''' <summary>
-    ''' A cancelled dialog leaves no server, so the list stays empty until the user connects again.
+    ''' A cancelled dialog keeps the server already connected, none at start.
     ''' </summary>
     Private Sub connect()
         Using xForm As New FMConnectDatabase
             xForm.mCSBuilder = New SqlConnectionStringBuilder
-            mCSBuilder = If(xForm.ShowDialog(Me) = DialogResult.OK, xForm.mCSBuilder, Nothing)
+            If xForm.ShowDialog(Me) = DialogResult.OK Then mCSBuilder = xForm.mCSBuilder
         End Using
         loadDatabase()
     End Sub
 
+    ''' <summary>
+    ''' Lists the databases again; the one selected stays selected while it is listed.
+    ''' </summary>
     Friend Sub loadDatabase()
+        Dim xSelected As String = If(xDatabaseView.CurrentRow Is Nothing, Nothing, CStr(xDatabaseView.CurrentRow.Cells(0).Value))
         mDatabaseList = New List(Of DatabaseInfo)
         Dim xTable As New DataTable
         For Each xColumn As String In {"数据库", "状态", "用户模式", "恢复模式", "只读", "自动收缩", "大小(MB)"}
@@ -44,6 +48,9 @@ Public Class FMMain
             End Try
         End If
         xDatabaseView.DataSource = xTable
+        For Each xRow As DataGridViewRow In xDatabaseView.Rows
+            If CStr(xRow.Cells(0).Value) = xSelected Then xDatabaseView.CurrentCell = xRow.Cells(0)
+        Next
     End Sub
 
     Private Function selectedDatabase() As DatabaseInfo

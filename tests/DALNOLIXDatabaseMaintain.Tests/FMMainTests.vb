@@ -1,3 +1,4 @@
+Imports System.Data.SqlClient
 Imports System.IO
 Imports DevComponents.DotNetBar
 
@@ -94,7 +95,12 @@ Public Class FMMainTests : Implements IClassFixture(Of MainFixture)
         Assert.Equal("在线状态", shown(xName)(1))
         Assert.Equal("多用户", shown(xName)(2))
         Assert.True(CDbl(shown(xName)(6)) > 0)
-        Assert.Contains(mMain.mDatabaseList, Function(p) p.mName = xName)
+        Assert.Null(shown("master"))
+        Dim xNames = mMain.mDatabaseList.Select(Function(p) p.mName).ToList
+        Assert.Equal(xNames.OrderBy(Function(p) p, StringComparer.Ordinal), xNames)
+        mDriver.expect(Of FMConnectDatabase)(Sub(f) f.xCancel.PerformClick())
+        click(mMain.xConnect)
+        Assert.NotNull(shown(xName))
     End Sub
 
     <Fact>
@@ -117,7 +123,6 @@ Public Class FMMainTests : Implements IClassFixture(Of MainFixture)
         For Each xCase In {Tuple.Create(mMain.xOffline, "脱机状态", 1), Tuple.Create(mMain.xEmergency, "紧急状态", 1),
                            Tuple.Create(mMain.xOnline, "在线状态", 1), Tuple.Create(mMain.xSingleUser, "单用户", 2),
                            Tuple.Create(mMain.xRestrictedUser, "限制用户", 2), Tuple.Create(mMain.xMultiUser, "多用户", 2)}
-            selectDatabase(xName)
             click(xCase.Item1)
             Assert.Equal(xCase.Item2, shown(xName)(xCase.Item3))
         Next
@@ -138,8 +143,6 @@ Public Class FMMainTests : Implements IClassFixture(Of MainFixture)
         Assert.StartsWith("数据库备份已完成", mDriver.mMessages.Last)
         Dim xBackup As String = Directory.GetFiles(xFolder).Single
         TestServer.execute(xName, "DELETE FROM Thing")
-
-        selectDatabase(xName)
         restore(mMain.xRestore, xBackup)
         Assert.Equal(5, TestServer.execute(xName, "SELECT COUNT(*) FROM Thing"))
 
@@ -169,6 +172,7 @@ Public Class FMMainTests : Implements IClassFixture(Of MainFixture)
         Dim xLog As String = xData.Substring(0, xData.Length - 4) & "_log.ldf"
         For Each xRebuild As Boolean In {False, True}
             selectDatabase(xName)
+            click(If(xRebuild, mMain.xMultiUser, mMain.xRestrictedUser))
             click(mMain.xDetach)
             Assert.Null(shown(xName))
             If xRebuild Then File.Delete(xLog)
@@ -182,6 +186,7 @@ Public Class FMMainTests : Implements IClassFixture(Of MainFixture)
                 End Sub)
             click(mMain.xAttach)
             Assert.Equal("在线状态", shown(xName)(1))
+            Assert.Equal(If(xRebuild, "多用户", "限制用户"), shown(xName)(2))
             Assert.True(File.Exists(xLog))
         Next
     End Sub
@@ -192,7 +197,6 @@ Public Class FMMainTests : Implements IClassFixture(Of MainFixture)
         mDriver.expectMessage(DialogResult.No)
         click(mMain.xDrop)
         Assert.NotNull(shown(xName))
-        selectDatabase(xName)
         mDriver.expectMessage(DialogResult.Yes)
         click(mMain.xDrop)
         Assert.Null(shown(xName))
@@ -205,11 +209,8 @@ Public Class FMMainTests : Implements IClassFixture(Of MainFixture)
         mDriver.expectMessage()
         click(mMain.xCheck)
         Assert.Contains("single user", mDriver.mMessages.Single)
-        selectDatabase(xName)
         click(mMain.xSingleUser)
-        selectDatabase(xName)
         click(mMain.xCheck)
-        selectDatabase(xName)
         click(mMain.xShrink)
         Assert.Single(mDriver.mMessages)
     End Sub
@@ -287,7 +288,11 @@ Public Class FMMainTests : Implements IClassFixture(Of MainFixture)
                 f.xPwd2.TextBox.Text = "Pw#2"
                 f.xOK.RaiseClick()
             End Sub)
-        mDriver.expect(Of FMDBUserManager)(Sub(f) f.xDele.RaiseClick())
+        mDriver.expect(Of FMDBUserManager)(
+            Sub(f)
+                xListed.Add(signsIn(xName, xUser, "Pw#2") & " " & signsIn(xName, xUser, "Pw#1"))
+                f.xDele.RaiseClick()
+            End Sub)
         mDriver.expectMessage(DialogResult.Yes)
         mDriver.expect(Of FMDBUserManager)(
             Sub(f)
@@ -295,6 +300,20 @@ Public Class FMMainTests : Implements IClassFixture(Of MainFixture)
                 f.Close()
             End Sub)
         click(mMain.xUser)
-        Assert.Equal({xUser, "0"}, xListed.ToArray)
+        Assert.Equal({xUser, "True False", "0"}, xListed.ToArray)
     End Sub
+
+    Private Shared Function signsIn(ByVal pDatabase As String, ByVal pUser As String, ByVal pPassword As String) As Boolean
+        Dim xBuilder As SqlConnectionStringBuilder = TestServer.builder(pDatabase)
+        xBuilder.UserID = pUser
+        xBuilder.Password = pPassword
+        Try
+            Using xConn As New SqlConnection(xBuilder.ConnectionString)
+                xConn.Open()
+            End Using
+            Return True
+        Catch ex As SqlException
+            Return False
+        End Try
+    End Function
 End Class

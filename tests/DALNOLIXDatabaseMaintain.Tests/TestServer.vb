@@ -2,11 +2,9 @@ Imports System.Data.SqlClient
 
 ''' <summary>
 ''' The SQL Server that BACKEND_SQL_SERVER and BACKEND_SQL_PASSWORD name (tests/run-all.sh starts
-''' the stand-in and sets both), and a database of its own for each test class.
+''' the stand-in and sets both), and new databases on it for the tests.
 ''' </summary>
-Public Class TestServer : Implements IDisposable
-    Public ReadOnly mDatabase As String = newDatabase()
-
+Public Class TestServer
     Public Shared Function builder(ByVal pDatabase As String) As SqlConnectionStringBuilder
         Dim xServer As String = Environment.GetEnvironmentVariable("BACKEND_SQL_SERVER")
         Assert.False(String.IsNullOrEmpty(xServer), "BACKEND_SQL_SERVER is not set")
@@ -39,8 +37,4 @@ Public Class TestServer : Implements IDisposable
             Return xDA.getUserDatabase().Find(Function(p) p.mName = pDatabase)
         End Using
     End Function
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        If find(mDatabase) IsNot Nothing Then execute("master", "DROP DATABASE [" & mDatabase & "]")
-    End Sub
 End Class
