@@ -25,4 +25,4 @@ done
 
 PACKAGES=$(dotnet nuget locals global-packages -l | sed 's/^global-packages: //')
 timeout 1800 mono "$PACKAGES/xunit.runner.console/2.9.3/tools/net452/xunit.console.exe" \
-    tests/*/bin/Debug/net48/*.Tests.dll -noshadow
+    tests/*/bin/Debug/net48/*.Tests.dll -noappdomain
