@@ -24,7 +24,8 @@ namespace Mana.DBProxy
 
     /// <summary>
     /// Builds SQL from fields, conditions and orders and runs it through a ConnectionManager. Every
-    /// value reaches the server as a parameter; queued statements run as one batch.
+    /// value reaches the server as a parameter; queued statements run together, in batches under
+    /// the server's parameter limit.
     /// </summary>
     public class DBAgent : IDisposable
     {
