@@ -48,8 +48,12 @@ Public Class FMMain
             End Try
         End If
         xDatabaseView.DataSource = xTable
+        selectDatabase(xSelected)
+    End Sub
+
+    Friend Sub selectDatabase(ByVal pName As String)
         For Each xRow As DataGridViewRow In xDatabaseView.Rows
-            If CStr(xRow.Cells(0).Value) = xSelected Then xDatabaseView.CurrentCell = xRow.Cells(0)
+            If CStr(xRow.Cells(0).Value) = pName Then xDatabaseView.CurrentCell = xRow.Cells(0)
         Next
     End Sub
 

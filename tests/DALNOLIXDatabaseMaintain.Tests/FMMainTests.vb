@@ -58,9 +58,7 @@ Public Class FMMainTests : Implements IClassFixture(Of MainFixture)
 
     Private Sub selectDatabase(ByVal pName As String)
         FormDriver.onUi(Sub()
-                            For Each xRow As DataGridViewRow In mMain.xDatabaseView.Rows
-                                If CStr(xRow.Cells(0).Value) = pName Then mMain.xDatabaseView.CurrentCell = xRow.Cells(0)
-                            Next
+                            mMain.selectDatabase(pName)
                             Assert.Equal(pName, CStr(mMain.xDatabaseView.CurrentRow.Cells(0).Value))
                         End Sub)
     End Sub
