@@ -193,7 +193,7 @@ namespace Mana.DBProxy
         public static bool isContentString(string strValue, string showMsg)
         {
             // Needs 1 to 1000 characters, so an empty string fails.
-            if (!Regex.IsMatch(strValue, @"^[\w#\.\r\n@\-，。]{1,1000}$", RegexOptions.IgnoreCase))
+            if (!Regex.IsMatch(strValue, @"^[\w#\.\s\r\n@\-，。]{1,1000}$", RegexOptions.IgnoreCase))
             {
                 info = showMsg + "含有系统不允许数据";
                 return false;

@@ -196,15 +196,14 @@ namespace Mana.DBProxy
                 }
                 this.createConnection();
             }
-            _previousConnectionState = _Connection.State;
+            // Only a connection opened here is left for the reader to close; one already open stays
+            // open, with the state that openConnection recorded.
             if (System.Data.ConnectionState.Closed == _Connection.State)
             {
-
+                _previousConnectionState = System.Data.ConnectionState.Closed;
                 _Connection.Open();
+                pCmdBehavior = System.Data.CommandBehavior.CloseConnection;
             }
-            // For an owned connection, CloseConnection is set even when it was already open, so
-            // closing the reader closes it.
-            pCmdBehavior = System.Data.CommandBehavior.CloseConnection;
             return SuccessFailResult.mSuccessResult;
         }
         /// <summary>

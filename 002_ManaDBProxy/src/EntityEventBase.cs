@@ -16,18 +16,22 @@ namespace Mana.DBProxy
         /// <summary>
         /// 发况开始编辑时发生的事件
         /// </summary>
+        [field: NonSerialized]
         public event EventHandler eBeginEdit;
         /// <summary>
         /// 发生完成编辑时发生的事件
         /// </summary>
+        [field: NonSerialized]
         public event EventHandler eEndEdit;
         /// <summary>
         /// 更改了值时发生的事件
         /// </summary>
+        [field: NonSerialized]
         public event EventHandler<ValueChangedEventArgs> eValueChanged;
         /// <summary>
         /// 更改了数据行的状态时发生的事件
         /// </summary>
+        [field: NonSerialized]
         public event EventHandler<RowStateChangedEventArgs> eRowStateChanged;
         /// <summary>
         /// 发生数据行的状态更改事件。

@@ -31,6 +31,11 @@ namespace Mana.DBProxy.Tests
                 lAgent.pageSize = 2;
                 Assert.Equal(2, lAgent.select("Page").Rows.Count);
                 Assert.False(lAgent.connection.State == ConnectionState.Open);
+                lAgent.openConnection();
+                Assert.Equal(3, lAgent.getCount("Page"));
+                Assert.Equal(ConnectionState.Open, lAgent.connection.State);
+                lAgent.closeConnection();
+                Assert.Equal(ConnectionState.Closed, lAgent.connection.State);
             }
         }
 

@@ -175,7 +175,7 @@ namespace Mana.DBProxy.Tests
                 Assert.Equal("kept by link", lVeto.mInfo);
                 lItem.Name = "go";
                 Assert.Equal(EMSuccessFail.success, lDA.deleteAndCallLink(lItem).mResult);
-                Assert.Equal(new[] { "insert 20", "update 20", "delete 20" }, ItemLink.mCalls.ToArray());
+                Assert.Equal(new[] { "insert 20 after 1", "update 20", "delete 20" }, ItemLink.mCalls.ToArray());
                 Assert.Equal(0, Convert.ToInt32(mServer.scalar("SELECT COUNT(*) FROM Item WHERE Id = 20")));
             }
         }

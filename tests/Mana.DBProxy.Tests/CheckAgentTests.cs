@@ -34,6 +34,7 @@ namespace Mana.DBProxy.Tests
             Assert.False(CheckAgent.isAgeString("0"));
             Assert.False(CheckAgent.isAgeString("200"));
             Assert.False(CheckAgent.isContentString("", "内容"));
+            Assert.True(CheckAgent.isContentString("two words", "内容"));
             Assert.True(CheckAgent.isNOString("", "编号"));
         }
 

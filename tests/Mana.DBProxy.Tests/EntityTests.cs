@@ -1,10 +1,14 @@
+using System;
 using System.Collections.Generic;
+using System.IO;
+using System.Runtime.Serialization.Formatters.Binary;
 using System.Data;
 using Mana.DBProxy.DBArmor;
 using Xunit;
 
 namespace Mana.DBProxy.Tests
 {
+    [Serializable]
     [DBTable("Person", mUseOriginalValue = true)]
     public class Person : EntityBase
     {
@@ -38,6 +42,12 @@ namespace Mana.DBProxy.Tests
             Assert.Equal(4, lSeen.Count);
             lPerson.commitChanged(false);
             Assert.Equal(DataRowState.Detached, lPerson.mRowState);
+            using (MemoryStream lStream = new MemoryStream())
+            {
+                new BinaryFormatter().Serialize(lStream, lPerson);
+                lStream.Position = 0;
+                Assert.Equal(DataRowState.Detached, ((Person)new BinaryFormatter().Deserialize(lStream)).mRowState);
+            }
         }
 
         [Fact]

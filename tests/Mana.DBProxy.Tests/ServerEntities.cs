@@ -62,14 +62,23 @@ namespace Mana.DBProxy.Tests
     }
 
     /// <summary>
-    /// Linked to ItemDA: records each call; a delete check vetoes an item named "keep".
+    /// Linked to ItemDA: records each call, an insert with the count of its item's rows in the
+    /// transaction; a delete check vetoes an item named "keep".
     /// </summary>
     [DBLink(typeof(ItemDA))]
     public class ItemLink : IDBLink
     {
         public static readonly List<string> mCalls = new List<string>();
 
-        public void linkInsert(object pLinkSender, object pLinkData, IDbTransaction pTrans) { mCalls.Add("insert " + ((Item)pLinkData).Id); }
+        public void linkInsert(object pLinkSender, object pLinkData, IDbTransaction pTrans)
+        {
+            using (IDbCommand lCommand = pTrans.Connection.CreateCommand())
+            {
+                lCommand.Transaction = pTrans;
+                lCommand.CommandText = "SELECT COUNT(*) FROM Item WHERE Id = " + ((Item)pLinkData).Id;
+                mCalls.Add("insert " + ((Item)pLinkData).Id + " after " + lCommand.ExecuteScalar());
+            }
+        }
         public void linkUpdate(object pLinkSender, object pLinkData, IDbTransaction pTrans) { mCalls.Add("update " + ((Item)pLinkData).Id); }
         public void linkDelete(object pLinkSender, object pLinkData, IDbTransaction pTrans) { mCalls.Add("delete " + ((Item)pLinkData).Id); }
         public void linkSelect(object pLinkSender, object pLinkData, IDbTransaction pTrans) { }

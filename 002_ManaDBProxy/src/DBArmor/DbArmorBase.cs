@@ -321,10 +321,10 @@ namespace Mana.DBProxy.DBArmor
                 {
                     mTran = pTran;
                 }
-                // On a single insert, linked handlers run before the main row is inserted, inside
-                // the same transaction.
-                callLinkInsert(pData, mTran);
+                // On a single insert, as on a batch, linked handlers run after the main row is
+                // inserted, inside the same transaction.
                 insertAndSubmitInternal(pData,false,pNotCheckKeyExist);
+                callLinkInsert(pData, mTran);
                 if (pTran == null)
                 {
                     commitTran();
