@@ -186,14 +186,14 @@ Public Class DatabaseDA : Inherits DbArmorBase(Of DatabaseInfo)
         If Not checkDBProcess(pDatabase) Then Return "数据库正被其他进程使用."
         Using aConn As New System.Data.SqlClient.SqlConnection(mConnectionString)
             aConn.Open()
-            ' SHRINKDATABASE (0) acts on the current database, so the database must be switched
-            ' first.
-            aConn.ChangeDatabase(pDatabase.mName)
             Dim aCmd As System.Data.SqlClient.SqlCommand = aConn.CreateCommand
             aCmd.CommandType = CommandType.Text
             aCmd.CommandText = "DBCC SHRINKDATABASE (0)"
             aCmd.CommandTimeout = 99999
             Try
+                ' SHRINKDATABASE (0) acts on the current database, so the database must be switched
+                ' first; an offline database fails here.
+                aConn.ChangeDatabase(pDatabase.mName)
                 aCmd.ExecuteNonQuery()
                 Return String.Empty
             Catch ex As Exception

@@ -65,9 +65,10 @@ Public Class FMConnectDatabase
         Me.xUserIDLab.Enabled = False
         Me.xUserPWD.Enabled = False
         Me.xUserPWDLab.Enabled = False
+        Me.xImport.Enabled = False
 
-        ' RunWorkerAsync throws if the worker is already busy; OK was disabled above so a second
-        ' test cannot start.
+        ' RunWorkerAsync throws if the worker is already busy; OK and Import were disabled above so
+        ' a second test cannot start.
         Me.xBackgroundWorker.RunWorkerAsync()
         Me.xProgressBar.Visible = True
         Me.xProgressBar.Value = 1
@@ -120,10 +121,11 @@ Public Class FMConnectDatabase
         Me.xAuthLab.Enabled = True
         Me.xWindows.Enabled = True
         Me.xSqlServer.Enabled = True
-        Me.xUserID.Enabled = True
-        Me.xUserIDLab.Enabled = True
-        Me.xUserPWD.Enabled = True
-        Me.xUserPWDLab.Enabled = True
+        Me.xImport.Enabled = True
+        Me.xUserID.Enabled = Not Me.xWindows.Checked
+        Me.xUserIDLab.Enabled = Not Me.xWindows.Checked
+        Me.xUserPWD.Enabled = Not Me.xWindows.Checked
+        Me.xUserPWDLab.Enabled = Not Me.xWindows.Checked
         Me.xProgressBar.Visible = False
         Me.xTimer.Enabled = False
     End Sub

@@ -102,7 +102,7 @@ Public Class FMScript
                 vResult.mValue = vExp.Message
                 vResult.mResult = EMHandleResult.Fail
             Finally
-                If pOnlyParse Then
+                If pOnlyParse AndAlso vDBAgent.connection.State = ConnectionState.Open Then
                     vDBAgent.executeNonQuery("SET PARSEONLY OFF")
                 End If
                 vDBAgent.closeConnection()

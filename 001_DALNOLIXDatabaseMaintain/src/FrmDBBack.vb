@@ -36,14 +36,14 @@ Public Class FrmDBBack
         ' prevents a second RunWorkerAsync while the worker is busy.
         xCancel.Enabled = False
         xTimer1.Start()
-        xWorker.RunWorkerAsync()
+        xWorker.RunWorkerAsync(txtFile.Text)
     End Sub
     Private Sub btnCancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles xCancel.Click
         Me.Close()
     End Sub
     Private Sub xWorker_DoWork(ByVal sender As System.Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles xWorker.DoWork
         Dim xPath As String
-        xPath = txtFile.Text
+        xPath = e.Argument
         ' Creates the folder again in case it was removed after the check in btnBack_Click.
         If IO.Directory.Exists(xPath) = False Then
             IO.Directory.CreateDirectory(xPath)
@@ -70,8 +70,8 @@ Public Class FrmDBBack
                 xCmd.Parameters.AddWithValue("@diskPath", xPath)
                 xCmd.ExecuteNonQuery()
             Catch ex As Exception
-                MsgBox("备份数据库出现错误" & vbCrLf & ex.Message, MsgBoxStyle.OkOnly, My.Application.Info.ProductName)
-                Exit Sub
+                ' RunWorkerCompleted reports the failure through e.Error.
+                Throw
             Finally
                 If sqlConn.State = ConnectionState.Open Then
                     sqlConn.Close()

@@ -100,9 +100,9 @@ Public Class FrmDBRestore
                                     If xSaveFileDialog.ShowDialog = DialogResult.OK Then
                                         xFileInfo = New FileInfo(xSaveFileDialog.FileName)
                                         xDatabaseFile = xSaveFileDialog.FileName
-                                        xLogFile = xDatabaseFile.Replace(".mdf", "_log.ldf")
-                                        ' For example, "C:\db\Shop.mdf" gives the database name
-                                        ' "Shop" and the log file "C:\db\Shop_log.ldf".
+                                        xLogFile = xDatabaseFile.ToLower.Replace(".mdf", "_log.ldf")
+                                        ' For example, "C:\db\Shop.MDF" gives the database name
+                                        ' "Shop" and the log file "c:\db\shop_log.ldf".
                                         xLogName = xFileInfo.Name.Replace(xFileInfo.Extension, "")
                                         If File.Exists(xDatabaseFile) Then
                                             MsgBox("您输入的数据库文件已存在!请重新输入", MsgBoxStyle.OkOnly, My.Application.Info.Title)
@@ -120,28 +120,25 @@ Public Class FrmDBRestore
                                     End If
                                 End While
 
-                                ' The access entries are added to the chosen folder on every pass
-                                ' through this branch, whether or not the folder is new.
-                                RightManager.AddDirectorySecurity(xFileInfo.DirectoryName, "Authenticated Users", System.Security.AccessControl.FileSystemRights.FullControl, System.Security.AccessControl.AccessControlType.Allow)
+                                ' The server's service account gets its access entry on the chosen
+                                ' folder on every pass through this branch, whether or not the folder
+                                ' is new.
                                 RightManager.AddDirectorySecurity(xFileInfo.DirectoryName, "NETWORK SERVICE", System.Security.AccessControl.FileSystemRights.Modify, System.Security.AccessControl.AccessControlType.Allow)
 
                             End If
                         End If
                     Else
                         ' The database is not listed, so the backup's own physical paths are used.
-                        ' Folders are created when missing, and only new folders get access
-                        ' entries.
+                        ' Folders are created when missing, and only new folders get the service
+                        ' account's access entry.
                         Dim xFInfo As New FileInfo(xDatabaseFile)
                         If My.Computer.FileSystem.DirectoryExists(xFInfo.DirectoryName) = False Then
                             My.Computer.FileSystem.CreateDirectory(xFInfo.DirectoryName)
-                            RightManager.AddDirectorySecurity(xFInfo.DirectoryName, "Authenticated Users", System.Security.AccessControl.FileSystemRights.FullControl, System.Security.AccessControl.AccessControlType.Allow)
                             RightManager.AddDirectorySecurity(xFInfo.DirectoryName, "NETWORK SERVICE", System.Security.AccessControl.FileSystemRights.Modify, System.Security.AccessControl.AccessControlType.Allow)
                         End If
                         xFInfo = New FileInfo(xLogFile)
                         If My.Computer.FileSystem.DirectoryExists(xFInfo.DirectoryName) = False Then
                             My.Computer.FileSystem.CreateDirectory(xFInfo.DirectoryName)
-
-                            RightManager.AddDirectorySecurity(xFInfo.DirectoryName, "Authenticated Users", System.Security.AccessControl.FileSystemRights.FullControl, System.Security.AccessControl.AccessControlType.Allow)
                             RightManager.AddDirectorySecurity(xFInfo.DirectoryName, "NETWORK SERVICE", System.Security.AccessControl.FileSystemRights.Modify, System.Security.AccessControl.AccessControlType.Allow)
                         End If
                     End If

@@ -8,7 +8,7 @@ Imports DevComponents.DotNetBar
 Public Class MainFixture : Implements IDisposable
     Public mMain As FMMain
 
-    Public Shared Sub login(ByVal pDriver As FormDriver, ByVal pPassword As String)
+    Public Shared Sub login(ByVal pDriver As FormDriver, ByVal pPassword As String, Optional ByVal pTesting As Action(Of FMConnectDatabase) = Nothing)
         pDriver.expect(Of FMConnectDatabase)(
             Sub(f)
                 f.xServer.Text = TestServer.builder("master").DataSource
@@ -16,6 +16,7 @@ Public Class MainFixture : Implements IDisposable
                 f.xUserID.Text = "sa"
                 f.xUserPWD.Text = pPassword
                 f.xOK.PerformClick()
+                If pTesting IsNot Nothing Then pTesting(f)
             End Sub)
     End Sub
 
@@ -85,10 +86,12 @@ Public Class FMMainTests : Implements IClassFixture(Of MainFixture)
     <Fact>
     Public Sub ConnectingAgainReportsAWrongPasswordThenListsTheDatabases()
         Dim xName As String = TestServer.newDatabase()
-        MainFixture.login(mDriver, "wrong")
+        Dim xImportWhileTesting As Boolean = True
+        MainFixture.login(mDriver, "wrong", Sub(f) xImportWhileTesting = f.xImport.Enabled)
         mDriver.expectMessage()
         MainFixture.login(mDriver, TestServer.builder("master").Password)
         click(mMain.xConnect)
+        Assert.False(xImportWhileTesting)
         Assert.Contains("Login failed for user 'sa'", mDriver.mMessages.Single)
         Assert.Equal("在线状态", shown(xName)(1))
         Assert.Equal("多用户", shown(xName)(2))
@@ -131,11 +134,18 @@ Public Class FMMainTests : Implements IClassFixture(Of MainFixture)
         Dim xName As String = selectNew()
         Dim xFolder As String = Path.Combine(Path.GetTempPath(), "backup" & xName)
         Directory.CreateDirectory(xFolder)
-        mDriver.expect(Of FrmDBBack)(
-            Sub(f)
-                f.txtFile.Text = xFolder
-                f.btnBack.PerformClick()
-            End Sub)
+        Dim xBack As Action(Of FrmDBBack) = Sub(f)
+                                                 f.txtFile.Text = xFolder
+                                                 f.btnBack.PerformClick()
+                                             End Sub
+        click(mMain.xOffline)
+        mDriver.expect(xBack)
+        mDriver.expectMessage()
+        mDriver.expect(Of FrmDBBack)(Sub(f) f.Close())
+        click(mMain.xBackup)
+        Assert.StartsWith("备份数据库出现错误", mDriver.mMessages.Single)
+        click(mMain.xOnline)
+        mDriver.expect(xBack)
         mDriver.expectMessage(DialogResult.Yes)
         click(mMain.xBackup)
         Assert.StartsWith("数据库备份已完成", mDriver.mMessages.Last)
@@ -211,6 +221,10 @@ Public Class FMMainTests : Implements IClassFixture(Of MainFixture)
         click(mMain.xCheck)
         click(mMain.xShrink)
         Assert.Single(mDriver.mMessages)
+        click(mMain.xOffline)
+        Using xDA As New DatabaseDA(TestServer.mMaster)
+            Assert.Contains("offline", xDA.shrinkDatabase(TestServer.find(xName)))
+        End Using
     End Sub
 
     <Fact>
