@@ -63,7 +63,7 @@ Public Class DatabaseDA : Inherits DbArmorBase(Of DatabaseInfo)
     ''' The enum member name is placed directly after SET, so each name must be a valid ALTER
     ''' DATABASE option. The same applies to the other setters below.
     ''' </summary>
-    Public Sub setDatabaseState(ByVal pDatabase As DatabaseInfo, ByVal pState As EmDatabaesState)
+    Public Sub setDatabaseState(ByVal pDatabase As DatabaseInfo, ByVal pState As EmDatabaseState)
         If Not Me.checkDBProcess(pDatabase) Then Return
         Using v As New SqlAgent
             v.connectionString = Me.mConnectionString

@@ -17,7 +17,7 @@ Public Enum EmDatabaseReadWrite
     READ_WRITE
 End Enum
 
-Public Enum EmDatabaesState
+Public Enum EmDatabaseState
     ONLINE
     '正在备份主设备或文件。
     RESTORING

@@ -39,7 +39,7 @@ Public Class FMMain
                     mDatabaseList = xDA.getUserDatabase()
                     For Each xDatabase As DatabaseInfo In mDatabaseList
                         xTable.Rows.Add(xDatabase.mName, getDatabaseStateText(xDatabase.mState), getDatabaseUserModeText(xDatabase.mUserAccess),
-                                        getDatabaseRecoveryModelext(xDatabase.mRecoveryModel), xDatabase.mReadonly, xDatabase.mIsAutoShrink,
+                                        getDatabaseRecoveryModelText(xDatabase.mRecoveryModel), xDatabase.mReadonly, xDatabase.mIsAutoShrink,
                                         xDA.getDatabaseSize(xDatabase))
                     Next
                 End Using
@@ -117,15 +117,15 @@ Public Class FMMain
     End Sub
 
     Private Sub xOnline_Click(ByVal sender As Object, ByVal e As EventArgs) Handles xOnline.Click
-        changeDatabase(Sub(pDA, pDatabase) pDA.setDatabaseState(pDatabase, EmDatabaesState.ONLINE))
+        changeDatabase(Sub(pDA, pDatabase) pDA.setDatabaseState(pDatabase, EmDatabaseState.ONLINE))
     End Sub
 
     Private Sub xOffline_Click(ByVal sender As Object, ByVal e As EventArgs) Handles xOffline.Click
-        changeDatabase(Sub(pDA, pDatabase) pDA.setDatabaseState(pDatabase, EmDatabaesState.OFFLINE))
+        changeDatabase(Sub(pDA, pDatabase) pDA.setDatabaseState(pDatabase, EmDatabaseState.OFFLINE))
     End Sub
 
     Private Sub xEmergency_Click(ByVal sender As Object, ByVal e As EventArgs) Handles xEmergency.Click
-        changeDatabase(Sub(pDA, pDatabase) pDA.setDatabaseState(pDatabase, EmDatabaesState.EMERGENCY))
+        changeDatabase(Sub(pDA, pDatabase) pDA.setDatabaseState(pDatabase, EmDatabaseState.EMERGENCY))
     End Sub
 
     Private Sub xMultiUser_Click(ByVal sender As Object, ByVal e As EventArgs) Handles xMultiUser.Click

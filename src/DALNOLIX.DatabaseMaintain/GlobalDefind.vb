@@ -2,21 +2,21 @@ Module GlobalDefind
     ''' <summary>
     ''' States not listed fall back to the same text as SUSPECT.
     ''' </summary>
-    Public Function getDatabaseStateText(ByVal pState As EmDatabaesState) As String
+    Public Function getDatabaseStateText(ByVal pState As EmDatabaseState) As String
         Select Case pState
-            Case EmDatabaesState.ONLINE
+            Case EmDatabaseState.ONLINE
                 Return "在线状态"
-            Case EmDatabaesState.OFFLINE
+            Case EmDatabaseState.OFFLINE
                 Return "脱机状态"
-            Case EmDatabaesState.EMERGENCY
+            Case EmDatabaseState.EMERGENCY
                 Return "紧急状态"
-            Case EmDatabaesState.RECOVERING
+            Case EmDatabaseState.RECOVERING
                 Return "恢复中"
-            Case EmDatabaesState.RECOVERY_PENDING
+            Case EmDatabaseState.RECOVERY_PENDING
                 Return "恢复中断"
-            Case EmDatabaesState.RESTORING
+            Case EmDatabaseState.RESTORING
                 Return "还原中"
-            Case EmDatabaesState.SUSPECT
+            Case EmDatabaseState.SUSPECT
                 Return "置疑"
             Case Else
                 Return "置疑"
@@ -42,7 +42,7 @@ Module GlobalDefind
     ''' <summary>
     ''' Models not listed are shown as unknown.
     ''' </summary>
-    Public Function getDatabaseRecoveryModelext(ByVal pState As EmDatabaseRecoveryModel) As String
+    Public Function getDatabaseRecoveryModelText(ByVal pState As EmDatabaseRecoveryModel) As String
         Select Case pState
             Case EmDatabaseRecoveryModel.FULL
                 Return "完整"

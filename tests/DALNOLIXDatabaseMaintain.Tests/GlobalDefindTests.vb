@@ -2,12 +2,12 @@ Public Class GlobalDefindTests
 
     <Fact>
     Public Sub StateModeAndModelTextsFallBackForUnlistedValues()
-        Assert.Equal("脱机状态", getDatabaseStateText(EmDatabaesState.OFFLINE))
-        Assert.Equal("置疑", getDatabaseStateText(CType(99, EmDatabaesState)))
+        Assert.Equal("脱机状态", getDatabaseStateText(EmDatabaseState.OFFLINE))
+        Assert.Equal("置疑", getDatabaseStateText(CType(99, EmDatabaseState)))
         Assert.Equal("单用户", getDatabaseUserModeText(EmDatabaseUserMode.SINGLE_USER))
         Assert.Equal("多用户", getDatabaseUserModeText(CType(9, EmDatabaseUserMode)))
-        Assert.Equal("简单", getDatabaseRecoveryModelext(EmDatabaseRecoveryModel.SIMPLE))
-        Assert.Equal("未知", getDatabaseRecoveryModelext(CType(0, EmDatabaseRecoveryModel)))
+        Assert.Equal("简单", getDatabaseRecoveryModelText(EmDatabaseRecoveryModel.SIMPLE))
+        Assert.Equal("未知", getDatabaseRecoveryModelText(CType(0, EmDatabaseRecoveryModel)))
     End Sub
 
     <Fact>
