@@ -20,7 +20,7 @@ Public Class FMAddUser
         End Set
     End Property
 
-    Private Sub FMPassword_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub FMAddUser_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         ' This overrides the designer's '*' with the system mask.
         xPwd.TextBox.UseSystemPasswordChar = True
         xPwd2.TextBox.UseSystemPasswordChar = True
@@ -45,9 +45,9 @@ Public Class FMAddUser
     End Sub
 
     ''' <summary>
-    ''' Wired only to xPwd2. Enter in the repeat box runs the same check as OK.
+    ''' Enter in the repeat box runs the same check as OK.
     ''' </summary>
-    Private Sub xPwd_KeyUp(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles xPwd2.KeyUp
+    Private Sub xPwd2_KeyUp(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles xPwd2.KeyUp
         If e.KeyCode = Keys.Enter Then
             xOK_Click(sender, e)
         End If

@@ -7,10 +7,7 @@ Public Class FMAdmin
 
     End Sub
 
-    ''' <summary>
-    ''' Wired to xOK through Handles, whatever the method is called.
-    ''' </summary>
-    Private Sub ButtonItem1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles xOK.Click
+    Private Sub xOK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles xOK.Click
 
     End Sub
 End Class

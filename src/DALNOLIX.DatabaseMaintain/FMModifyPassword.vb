@@ -2,7 +2,7 @@ Public Class FMModifyPassword
     Public Property mOldPassword As String
     Public Property mPassword As String
 
-    Private Sub FMPassword_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub FMModifyPassword_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         ' Masks the old password too; the designer sets no mask on it.
         xOldPassword.TextBox.UseSystemPasswordChar = True
         xNewPassword.TextBox.UseSystemPasswordChar = True
@@ -24,7 +24,7 @@ Public Class FMModifyPassword
         Me.DialogResult = Windows.Forms.DialogResult.Cancel
     End Sub
 
-    Private Sub xPwd_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles xPwd2.KeyUp
+    Private Sub xPwd2_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles xPwd2.KeyUp
         ' Only the repeat box submits on Enter.
         If e.KeyCode = Keys.Enter Then
             xOK_Click(sender, e)

@@ -1,15 +1,15 @@
 Public Class FrmAttachDB
 
-    Private Sub btnOK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles xAttach.Click
+    Private Sub xAttach_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles xAttach.Click
         ' Setting DialogResult closes the form when it is shown with ShowDialog.
         Me.DialogResult = System.Windows.Forms.DialogResult.OK
     End Sub
 
-    Private Sub btnCancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles xCancel.Click
+    Private Sub xCancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles xCancel.Click
         Me.DialogResult = System.Windows.Forms.DialogResult.Cancel
     End Sub
 
-    Private Sub btnDB_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles xData.Click
+    Private Sub xData_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles xData.Click
         If fileDB.ShowDialog() = Windows.Forms.DialogResult.OK Then
             Dim strDBFile As String = fileDB.FileName
             Me.txtDBFile.ControlText = strDBFile
@@ -31,7 +31,7 @@ Public Class FrmAttachDB
         End If
     End Sub
 
-    Private Sub btnLog_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles xLog.Click
+    Private Sub xLog_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles xLog.Click
         If fileLog.ShowDialog() = Windows.Forms.DialogResult.OK Then
             Me.txtLogFile.ControlText = fileLog.FileName
         End If

@@ -38,7 +38,7 @@ Public Class FrmDBBack
         xTimer1.Start()
         xWorker.RunWorkerAsync(txtFile.Text)
     End Sub
-    Private Sub btnCancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles xCancel.Click
+    Private Sub xCancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles xCancel.Click
         Me.Close()
     End Sub
     Private Sub xWorker_DoWork(ByVal sender As System.Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles xWorker.DoWork

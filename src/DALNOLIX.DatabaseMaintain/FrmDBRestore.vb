@@ -11,7 +11,7 @@ Public Class FrmDBRestore
     Private Sub btnRestore_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnRestore.Click
         Dim xDatabaseFile As String
         Dim xLogFile As String
-        Dim xLogName As String
+        Dim xDatabaseName As String
 
 
         ' Buttons stay disabled while the restore runs on the UI thread, so the DoEvents calls
@@ -71,17 +71,17 @@ Public Class FrmDBRestore
                     ' ToLower runs first so that any case of ".mdf" matches, e.g.
                     ' "D:\Data\Sales.MDF" gives "d:\data\sales_log.ldf".
                     xLogFile = mRestoreDB.mDatabaseFileInfo.filename.ToLower.Replace(".mdf", "_log.ldf")
-                    xLogName = mRestoreDB.mName
+                    xDatabaseName = mRestoreDB.mName
                 Else
                     Dim xFileInfo As FileInfo
                     xDatabaseFile = xDT.Rows(0)("PhysicalName")
                     xLogFile = xDT.Rows(1)("PhysicalName")
                     ' Without a target database, the backup's data-file logical name becomes the
                     ' database name.
-                    xLogName = strMDFLogicName
+                    xDatabaseName = strMDFLogicName
                     If FMMain.mDatabaseList.Exists(Function(p As DatabaseInfo) As Boolean
                                                        ' The name comparison ignores case.
-                                                       Return String.Compare(p.mName, xLogName, True) = 0
+                                                       Return String.Compare(p.mName, xDatabaseName, True) = 0
                                                    End Function) Then
 
 
@@ -93,7 +93,7 @@ Public Class FrmDBRestore
                         Else
                             If xResult = MsgBoxResult.No Then
                                 xSaveFileDialog.InitialDirectory = (New FileInfo(xDatabaseFile)).DirectoryName
-                                xSaveFileDialog.FileName = xLogName
+                                xSaveFileDialog.FileName = xDatabaseName
                                 ' This repeats until the data file, the log file and the database
                                 ' name are all unused. Cancelling the dialog abandons the restore.
                                 While True
@@ -103,13 +103,13 @@ Public Class FrmDBRestore
                                         xLogFile = xDatabaseFile.ToLower.Replace(".mdf", "_log.ldf")
                                         ' For example, "C:\db\Shop.MDF" gives the database name
                                         ' "Shop" and the log file "c:\db\shop_log.ldf".
-                                        xLogName = xFileInfo.Name.Replace(xFileInfo.Extension, "")
+                                        xDatabaseName = xFileInfo.Name.Replace(xFileInfo.Extension, "")
                                         If File.Exists(xDatabaseFile) Then
                                             MsgBox("您输入的数据库文件已存在!请重新输入", MsgBoxStyle.OkOnly, My.Application.Info.Title)
                                         ElseIf File.Exists(xLogFile) Then
                                             MsgBox("您输入的数据库日志文件已存在!请重新输入", MsgBoxStyle.OkOnly, My.Application.Info.Title)
                                         ElseIf FMMain.mDatabaseList.Exists(Function(p As DatabaseInfo) As Boolean
-                                                                               Return String.Compare(p.mName, xLogName, True) = 0
+                                                                               Return String.Compare(p.mName, xDatabaseName, True) = 0
                                                                            End Function) Then
                                             MsgBox("您输入的数据库逻辑名称已存在!请重新输入", MsgBoxStyle.OkOnly, My.Application.Info.Title)
                                         Else
@@ -158,7 +158,7 @@ Public Class FrmDBRestore
                 xCmd.CommandText &= ",MOVE @ldfLogicName to @ldfFile," & vbCrLf
                 ' REPLACE lets the restore overwrite an existing database and its files.
                 xCmd.CommandText &= "REPLACE;" & vbCrLf
-                xCmd.Parameters.AddWithValue("@dbName", xLogName)
+                xCmd.Parameters.AddWithValue("@dbName", xDatabaseName)
                 xCmd.Parameters.AddWithValue("@mdfLogicName", strMDFLogicName)
                 xCmd.Parameters.AddWithValue("@mdfFile", xDatabaseFile)
                 xCmd.Parameters.AddWithValue("@ldfLogicName", strLDFLogicName)
@@ -182,7 +182,7 @@ Public Class FrmDBRestore
             End Try
 
             ' This is reached only when nothing in the Try exited early.
-            MsgBox(String.Format("数据库还原成功,数据库逻辑名称{0},数据库文件路径为{1}", xLogName, xDatabaseFile), MsgBoxStyle.OkOnly, My.Application.Info.ProductName)
+            MsgBox(String.Format("数据库还原成功,数据库逻辑名称{0},数据库文件路径为{1}", xDatabaseName, xDatabaseFile), MsgBoxStyle.OkOnly, My.Application.Info.ProductName)
         End Using
     End Sub
 
@@ -194,7 +194,7 @@ Public Class FrmDBRestore
     End Sub
 
  
-    Private Sub btnCancel_Click_1(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnCancel.Click
+    Private Sub btnCancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnCancel.Click
         Me.Close()
     End Sub
 End Class
