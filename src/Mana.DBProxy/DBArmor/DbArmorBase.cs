@@ -656,7 +656,7 @@ namespace Mana.DBProxy.DBArmor
         /// <summary>
         /// 并非真正的条件结构，为私有的条件结构
         /// </summary>
-        private T _Condition1;
+        private T _Condition;
 
         /// <summary>
         /// 查询条件，任何对该实例的赋值将反映该实例
@@ -667,11 +667,11 @@ namespace Mana.DBProxy.DBArmor
             {
                 // The condition objects are created lazily and reused. Values set on them remain
                 // until the object is disposed.
-                if (this._Condition1 == null)
+                if (this._Condition == null)
                 {
-                    this._Condition1 = this.getEmptyData();
+                    this._Condition = this.getEmptyData();
                 }
-                return _Condition1;
+                return _Condition;
             }
 
         }
@@ -1027,9 +1027,9 @@ namespace Mana.DBProxy.DBArmor
                     {
                         this._LinkObject.Clear();
                     }
-                    if (this._Condition1 != null)
+                    if (this._Condition != null)
                     {
-                        this._Condition1.Dispose();
+                        this._Condition.Dispose();
                     }
                     if (this._ConditionFellow != null)
                     {
@@ -1052,7 +1052,7 @@ namespace Mana.DBProxy.DBArmor
                 _LinkObject = null;
                 this.mStatistics = null;
                 this.mOutput = null;
-                this._Condition1 = default(T);
+                this._Condition = default(T);
                 this._ConditionFellow = default(T);
             }
             finally
@@ -1164,7 +1164,7 @@ namespace Mana.DBProxy.DBArmor
             }
 
             //未添加状态需要设置
-            EntityBase lEntity = (EntityBase)pEntity;
+            EntityBase lEntity = pEntity;
             // The row is forced to Added whatever its previous state. If the submit fails, the
             // entity's own rollback restores its earlier state.
             lEntity.mRowState = DataRowState.Added;
@@ -1241,7 +1241,7 @@ namespace Mana.DBProxy.DBArmor
                 return SuccessFailResult<int>.mSuccessResult;
             }
             //未添加状态需要设置
-            EntityBase lEntity = (EntityBase)pEntity;
+            EntityBase lEntity = pEntity;
             lEntity.mRowState = DataRowState.Modified;
             //提交之后状态调整
             SuccessFailResult<int> lResult = this.submitInternal(pEntity, pRaiseEvent);
@@ -1308,7 +1308,7 @@ namespace Mana.DBProxy.DBArmor
                 throw new DBProxyException("本方法只支持从EntityBase继承的实体类");
             }
             //未添加状态需要设置
-            EntityBase lEntity = (EntityBase)pEntity;
+            EntityBase lEntity = pEntity;
             // Unlike insert and update, the row state is set to Deleted before the debug-mode
             // check, so debug mode still leaves the entity marked Deleted.
             lEntity.mRowState = DataRowState.Deleted;
@@ -1429,11 +1429,10 @@ namespace Mana.DBProxy.DBArmor
                 {
                     throw new DBProxyException("本方法只支持从EntityBase继承的实体类");
                 }
-                EntityBase lEntity = (EntityBase)lItem;
                 // Each entity starts from an empty element buffer, so parameters and conditions
                 // from the previous item never leak into its statement.
                 mDBAgent.clearElement();
-                switch (lEntity.mRowState)
+                switch (lItem.mRowState)
                 {
                     case DataRowState.Added:
                         if (this.mDisableInsert)
@@ -2497,7 +2496,7 @@ namespace Mana.DBProxy.DBArmor
             T lData = this.getEmptyData();
             if (this.mUseOriginalValue)
             {
-                lData._OriginalData = (EntityBase)this.getEmptyData();
+                lData._OriginalData = this.getEmptyData();
             }
             PropertyInfo[] lProps = typeof(T).GetProperties();
             if (lProps == null || lProps.Length == 0)
@@ -2536,7 +2535,7 @@ namespace Mana.DBProxy.DBArmor
                 lData = this.getEmptyData(lDataCreator);
                 if (this.mUseOriginalValue)
                 {
-                    lData._OriginalData = (EntityBase)this.getEmptyData(lDataCreator);
+                    lData._OriginalData = this.getEmptyData(lDataCreator);
                 }
                 lProps = typeof(T).GetProperties();
                 if (lProps == null || lProps.Length == 0)
@@ -2666,7 +2665,7 @@ namespace Mana.DBProxy.DBArmor
             T lData = this.getEmptyData();
             if (this.mUseOriginalValue)
             {
-                lData._OriginalData = (EntityBase)this.getEmptyData();
+                lData._OriginalData = this.getEmptyData();
             }
             PropertyInfo[] lProps = typeof(T).GetProperties();
             if (lProps == null || lProps.Length == 0)
@@ -2728,9 +2727,9 @@ namespace Mana.DBProxy.DBArmor
             return new T();
         }
 
-        protected DBArmorFunction<T> getArmorFunctionObject(SupportDb e1)
+        protected DBArmorFunction<T> getArmorFunctionObject(SupportDb pDbType)
         {
-            switch (e1)
+            switch (pDbType)
             {
                 case SupportDb.oleDb:
                     return new OleDBArmorFunction<T>(this);
@@ -2744,7 +2743,7 @@ namespace Mana.DBProxy.DBArmor
             return new SqlDBArmorFunction<T>(this);
         }
 
-        protected DBArmorStatistics<T> getDBArmorStatistics(SupportDb e1)
+        protected DBArmorStatistics<T> getDBArmorStatistics(SupportDb pDbType)
         {
             return new SqlDBArmorStatistics<T>(this);
         }
