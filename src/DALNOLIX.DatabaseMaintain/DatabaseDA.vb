@@ -198,7 +198,6 @@ Public Class DatabaseDA : Inherits DbArmorBase(Of DatabaseInfo)
                 Return String.Empty
             Catch ex As Exception
                 Return ex.Message
-            Finally
             End Try
         End Using
 
